@@ -433,8 +433,8 @@ Public Class NetGraph
                 Next
                 RenderGraphData(data)
                 ' Response.End aborts the thread. The Catch below still runs for that abort, and
-                ' the abort then carries on. Both render paths already call Response.End
-                ' themselves.
+                ' under Mono the abort may not carry on, so the page renders on; both render paths
+                ' have already sent their data and suppressed any further content.
                 Page.Response.End()
             End If
         Catch ex As Exception
@@ -515,10 +515,12 @@ Public Class NetGraph
             "</Result>"
         Next
         data &= "</Results>"
-        ' Clear drops page markup already buffered, so the reply is only XML, and End stops the
-        ' page from rendering after it.
+        ' Clear drops page markup already buffered and SuppressContent drops any written after
+        ' the flush, so the reply is only XML even if the page renders on after End.
         Page.Response.Clear()
         Page.Response.Write(data)
+        Page.Response.Flush()
+        Page.Response.SuppressContent = True
         Page.Response.End()
     End Sub
 
@@ -556,11 +558,13 @@ Public Class NetGraph
         encoderParameters.Param(0) = myEncoderParam
 
         ' Clearing first leaves only JPEG bytes in the buffered response. The content type can
-        ' still be set after Save because nothing is sent before End.
+        ' still be set after Save because nothing is sent before the flush.
         response.Clear()
         bmp.Save(response.OutputStream, imageEncoder, encoderParameters)
 
         response.ContentType = "image/jpeg"
+        response.Flush()
+        response.SuppressContent = True
         response.End()
 
     End Sub
@@ -893,8 +897,8 @@ Public Class NetGraph
         Next
         ' These lines close the fill polygon: down to the axis, back along it to marginLeft, and
         ' up to the first point.
-        pnts.AddLine(New Point(Convert.ToInt32(currentXPos), yPos), New Point(Convert.ToInt32(currentXPos), bmp.Height - marginBottom))
-        pnts.AddLine(New Point(Convert.ToInt32(currentXPos), bmp.Height - marginBottom), New Point(marginLeft, bmp.Height - marginBottom))
+        pnts.AddLine(New Point(last.X, yPos), New Point(last.X, bmp.Height - marginBottom))
+        pnts.AddLine(New Point(last.X, bmp.Height - marginBottom), New Point(marginLeft, bmp.Height - marginBottom))
         pnts.AddLine(New Point(marginLeft, bmp.Height - marginBottom), pntStart)
         ' The percentage becomes alpha: 50 gives 127.5, which Convert.ToInt32 rounds to even,
         ' giving 128. Values outside 0-100 give an alpha that Color.FromArgb rejects.

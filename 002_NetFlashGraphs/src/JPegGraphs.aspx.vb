@@ -144,14 +144,14 @@ Public Class JPegGraphs
         ' Resolving from the application root keeps the image path the same whatever folder the
         ' page sits in. If the file is missing, the Bitmap constructor throws and the exception
         ' leaves this handler.
-        Dim filename As String = Server.MapPath(Request.ApplicationPath) & "\Images\BG_Menu_Bar.gif"
+        Dim filename As String = Server.MapPath(Request.ApplicationPath) & "/Images/BG_Menu_Bar.gif"
         Dim menubar As Bitmap = New Bitmap(filename)
         ' The texture brush repeats the image from the origin across a rectangle sized to the
         ' output bitmap, so any chart size is covered. For example, a 400x300 chart with a 20x30
         ' tile gets 20 by 10 copies.
         e.Grahics.FillRectangle(New TextureBrush(menubar), New RectangleF(0, 0, e.Bitmap.Width, e.Bitmap.Height))
 
-        Dim logopath As String = Server.MapPath(Request.ApplicationPath) & "\Images\Header.png"
+        Dim logopath As String = Server.MapPath(Request.ApplicationPath) & "/Images/Header.png"
 
         ' The logo must be drawn after the fill, or the tiles would paint over it.
         Dim logoimage As New Bitmap(logopath)

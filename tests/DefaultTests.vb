@@ -1,0 +1,60 @@
+Imports System.Xml
+Imports Xunit
+
+Public Class DefaultTests
+
+    Private Shared ReadOnly MovieNames As String() = {"NetFlashLine", "NetFlashBar", "NetFlashPie", "NetFlashLine", "NetFlashBar", "NetFlashPie"}
+
+    Private Shared Function GraphData(ByVal ctrl As String, ByVal graphType As String) As XmlDocument
+        Dim document As New XmlDocument()
+        document.LoadXml(Site.Text("Default.aspx?Ctrl=" & ctrl & "&GraphType=" & graphType))
+        Return document
+    End Function
+
+    <Fact>
+    Public Sub PageShowsSixMoviesWithTheirGraphsSettings()
+        Dim movies As String() = Site.Attributes(Site.Text("Default.aspx"), "<param name=""movie"" value=""([^""]*)""")
+        Assert.Equal(6, movies.Length)
+        For n As Integer = 1 To 6
+            Dim movie As String = movies(n - 1)
+            Assert.StartsWith("/NetFlashGraphs/FlashResources/" & MovieNames(n - 1) & ".swf?GraphType=" & MovieNames(n - 1).Replace("NetFlash", "Flash") & "&", movie)
+            Assert.Contains("&PostURL=/NetFlashGraphs/Default.aspx&UniqueID=NetGraph" & n & "&", movie)
+            Assert.Contains("&BgColor=FFFFFF&", movie)
+            Assert.NotEmpty(Site.Fetch(movie.Substring(0, movie.IndexOf("?"))))
+        Next
+        ' Navy and SteelBlue, set on the line graphs only; the others keep Render's defaults.
+        Assert.Contains("&FillColor=4682B4&FontColor=000000&LineColor=000080&", movies(0))
+        Assert.Contains("&FillColor=FFFFFF&FontColor=000000&LineColor=000000&", movies(1))
+    End Sub
+
+    <Fact>
+    Public Sub DataAnswersOfAllSixGraphsParseAsXml()
+        For n As Integer = 1 To 6
+            Assert.NotEmpty(GraphData("NetGraph" & n, MovieNames(n - 1).Replace("NetFlash", "Flash")).SelectNodes("/Results/Result"))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DataAnswerHoldsEachItemInOrderWithDefaultColoursInTurn()
+        Dim results As XmlNodeList = GraphData("NetGraph3", "FlashPie").SelectNodes("/Results/Result")
+        Assert.Equal({"Wheat", "Rice", "Corn", "Barley"}, results.Cast(Of XmlNode)().Select(Function(r) r("Label").InnerText))
+        Assert.Equal({"0000FF", "FF0000", "008000", "FFA500"}, results.Cast(Of XmlNode)().Select(Function(r) r("ItemColor").InnerText))
+        Assert.Equal("27552", results(3)("Value").InnerText)
+        ' Items with a colour of their own keep it.
+        Dim colours = GraphData("NetGraph2", "FlashBar").SelectNodes("/Results/Result/ItemColor").Cast(Of XmlNode)().Select(Function(c) c.InnerText).ToArray()
+        Assert.Equal(12, colours.Length)
+        Assert.Equal("FF0000", colours(0))
+        Assert.Equal("800080", colours(11))
+    End Sub
+
+    <Theory>
+    <InlineData("Ctrl=NetGraph1")>
+    <InlineData("Ctrl=NetGraph1&GraphType=Flash")>
+    <InlineData("Ctrl=NetGraph9&GraphType=FlashLine")>
+    Public Sub DataRequestThatNamesNoGraphOrTypeAnswersThePage(ByVal query As String)
+        Dim page As String = Site.Text("Default.aspx?" & query)
+        Assert.Contains("<html", page)
+        Assert.Equal(6, Site.Attributes(page, "(<object )").Length)
+    End Sub
+
+End Class
