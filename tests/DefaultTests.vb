@@ -3,7 +3,8 @@ Imports Xunit
 
 Public Class DefaultTests
 
-    Private Shared ReadOnly MovieNames As String() = {"NetFlashLine", "NetFlashBar", "NetFlashPie", "NetFlashLine", "NetFlashBar", "NetFlashPie"}
+    ' Each graph's movie is named Net & its GraphType.
+    Private Shared ReadOnly GraphTypes As String() = {"FlashLine", "FlashBar", "FlashPie", "FlashLine", "FlashBar", "FlashPie"}
 
     Private Shared Function GraphData(ByVal ctrl As String, ByVal graphType As String) As XmlDocument
         Dim document As New XmlDocument()
@@ -17,7 +18,7 @@ Public Class DefaultTests
         Assert.Equal(6, movies.Length)
         For n As Integer = 1 To 6
             Dim movie As String = movies(n - 1)
-            Assert.StartsWith("/NetFlashGraphs/FlashResources/" & MovieNames(n - 1) & ".swf?GraphType=" & MovieNames(n - 1).Replace("NetFlash", "Flash") & "&", movie)
+            Assert.StartsWith("/NetFlashGraphs/FlashResources/Net" & GraphTypes(n - 1) & ".swf?GraphType=" & GraphTypes(n - 1) & "&", movie)
             Assert.Contains("&PostURL=/NetFlashGraphs/Default.aspx&UniqueID=NetGraph" & n & "&", movie)
             Assert.Contains("&BgColor=FFFFFF&", movie)
             Assert.NotEmpty(Site.Fetch(movie.Substring(0, movie.IndexOf("?"))))
@@ -30,7 +31,7 @@ Public Class DefaultTests
     <Fact>
     Public Sub DataAnswersOfAllSixGraphsParseAsXml()
         For n As Integer = 1 To 6
-            Assert.NotEmpty(GraphData("NetGraph" & n, MovieNames(n - 1).Replace("NetFlash", "Flash")).SelectNodes("/Results/Result"))
+            Assert.NotEmpty(GraphData("NetGraph" & n, GraphTypes(n - 1)).SelectNodes("/Results/Result"))
         Next
     End Sub
 

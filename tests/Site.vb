@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports System.IO
 Imports System.Net
 Imports System.Text.RegularExpressions
 
