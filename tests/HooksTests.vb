@@ -11,10 +11,7 @@ Public Class HooksTests
     ''' The JPEG answer of graph n (1 to 3) on the page, through the URL that the page gives it.
     ''' </summary>
     Private Shared Function GraphJpeg(ByVal n As Integer) As Byte()
-        Dim contentType As String = Nothing
-        Dim data As Byte() = Site.Fetch(Site.Attributes(Site.Text("Hooks.aspx"), "<img src=""([^""]*)""")(n - 1), contentType)
-        Assert.Equal("image/jpeg", contentType)
-        Return data
+        Return Site.Jpeg(Site.ImageSources("Hooks.aspx")(n - 1))
     End Function
 
     <Fact>

@@ -6,17 +6,11 @@ Public Class JPegGraphsTests
 
     Private Shared ReadOnly GraphTypes As String() = {"JpgLine", "JpgBar", "JpgPie", "JpgLine", "JpgBar", "JpgPie"}
 
-    Private Shared Function ImageSources() As String()
-        Return Site.Attributes(Site.Text("JPegGraphs.aspx"), "<img src=""([^""]*)""")
-    End Function
-
     ''' <summary>
     ''' Fetches graph n's image through the URL that the page gives it.
     ''' </summary>
     Private Shared Function GraphImage(ByVal n As Integer) As Bitmap
-        Dim contentType As String = Nothing
-        Dim data As Byte() = Site.Fetch(ImageSources()(n - 1), contentType)
-        Assert.Equal("image/jpeg", contentType)
+        Dim data As Byte() = Site.Jpeg(Site.ImageSources("JPegGraphs.aspx")(n - 1))
         ' The answer holds the JPEG alone, up to its end marker.
         Assert.Equal(New Byte() {&HFF, &HD9}, data.Skip(data.Length - 2).ToArray())
         Dim image As New Bitmap(New MemoryStream(data))
@@ -26,7 +20,7 @@ Public Class JPegGraphsTests
 
     <Fact>
     Public Sub PageShowsSixImagesThatPointBackAtThePage()
-        Dim sources As String() = ImageSources()
+        Dim sources As String() = Site.ImageSources("JPegGraphs.aspx")
         Assert.Equal(6, sources.Length)
         For n As Integer = 1 To 6
             Assert.StartsWith(Site.Root & "JPegGraphs.aspx?Ctrl=NetGraph" & n & "&", sources(n - 1))

@@ -28,6 +28,23 @@ Public Module Site
         Return Regex.Matches(page, pattern).Cast(Of Match)().Select(Function(m) WebUtility.HtmlDecode(m.Groups(1).Value)).ToArray()
     End Function
 
+    ''' <summary>
+    ''' The src of each img on the page, in order.
+    ''' </summary>
+    Public Function ImageSources(ByVal page As String) As String()
+        Return Attributes(Text(page), "<img src=""([^""]*)""")
+    End Function
+
+    ''' <summary>
+    ''' The answer to url, which must be a JPEG.
+    ''' </summary>
+    Public Function Jpeg(ByVal url As String) As Byte()
+        Dim contentType As String = Nothing
+        Dim data As Byte() = Fetch(url, contentType)
+        Xunit.Assert.Equal("image/jpeg", contentType)
+        Return data
+    End Function
+
     Public Sub AssertColor(ByVal expected As Color, ByVal image As Bitmap, ByVal x As Integer, ByVal y As Integer)
         ' JPEG shifts colours a little; 40 per channel still tells the site's colours apart.
         Dim actual As Color = image.GetPixel(x, y)
