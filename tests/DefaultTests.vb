@@ -14,8 +14,11 @@ Public Class DefaultTests
 
     <Fact>
     Public Sub PageShowsSixMoviesWithTheirGraphsSettings()
-        Dim movies As String() = Site.Attributes(Site.Text("Default.aspx"), "<param name=""movie"" value=""([^""]*)""")
+        Dim page As String = Site.Text("Default.aspx")
+        Dim movies As String() = Site.Attributes(page, "<param name=""movie"" value=""([^""]*)""")
         Assert.Equal(6, movies.Length)
+        ' The embed tag gets the same movie with its settings.
+        Assert.Equal(movies, Site.Attributes(page, "<embed src=""([^""]*)"""))
         For n As Integer = 1 To 6
             Dim movie As String = movies(n - 1)
             Assert.StartsWith("/NetFlashGraphs/FlashResources/Net" & GraphTypes(n - 1) & ".swf?GraphType=" & GraphTypes(n - 1) & "&", movie)
@@ -23,9 +26,16 @@ Public Class DefaultTests
             Assert.Contains("&BgColor=FFFFFF&", movie)
             Assert.NotEmpty(Site.Fetch(movie.Substring(0, movie.IndexOf("?"))))
         Next
-        ' Navy and SteelBlue, set on the line graphs only; the others keep Render's defaults.
+        ' Navy and SteelBlue, set on the line graphs only; the others keep the declared defaults.
         Assert.Contains("&FillColor=4682B4&FontColor=000000&LineColor=000080&", movies(0))
-        Assert.Contains("&FillColor=FFFFFF&FontColor=000000&LineColor=000000&", movies(1))
+        Assert.Contains("&FillColor=00FF00&FontColor=000000&LineColor=000000&", movies(1))
+        Assert.Contains("?GraphType=FlashBar&FillTransparency=50&", movies(1))
+    End Sub
+
+    <Fact>
+    Public Sub MovieSettingsHoldAPagePathWithAQuote()
+        Dim movies As String() = Site.Attributes(Site.Text("Default.aspx/a%22b"), "<param name=""movie"" value=""([^""]*)""")
+        Assert.Contains("&PostURL=/NetFlashGraphs/Default.aspx/a""b&", movies(0))
     End Sub
 
     <Fact>

@@ -43,7 +43,7 @@ Public Class NetGraph
             ' the type's default: Color.Empty for colours, 0 for integers, the zero member for
             ' enums. The Catch branch only runs when a stored value cannot be converted, so the
             ' fallback in the Catch is not the unset value. The same holds for every property
-            ' below.
+            ' below but FillOpacity and GraphType, which return their declared defaults when unset.
             Try
                 Return CType(ViewState("GradientColor"), Color)
             Catch ex As Exception
@@ -61,7 +61,7 @@ Public Class NetGraph
     Public Property FillOpacity() As Integer
         Get
             Try
-                Return CType(ViewState("FillOpacity"), Integer)
+                Return CType(If(ViewState("FillOpacity"), 50), Integer)
             Catch ex As Exception
                 Return 50
             End Try
@@ -153,7 +153,7 @@ Public Class NetGraph
     Public Property GraphType() As GraphType
         Get
             Try
-                Return CType(ViewState("GraphType"), GraphType)
+                Return CType(If(ViewState("GraphType"), GraphType.JpgPie), GraphType)
             Catch ex As Exception
                 Return GraphType.JpgPie
             End Try
@@ -241,10 +241,12 @@ Public Class NetGraph
         End Get
     End Property
 
+    Private _font As Font
     Private ReadOnly Property MyFont() As Font
         Get
-            ' A new Font object is created on each access.
-            Return New Font("Arial", 8, FontStyle.Bold)
+            ' The Font object is created on the first access and shared by the later ones.
+            If _font Is Nothing Then _font = New Font("Arial", 8, FontStyle.Bold)
+            Return _font
         End Get
     End Property
 
@@ -261,7 +263,7 @@ Public Class NetGraph
         ' their DefaultValue. Writing a value here stores it in ViewState.
         If GridLineColor.IsEmpty Then GridLineColor = Color.Black
         If LineColor.IsEmpty Then LineColor = Color.Black
-        If FillColor.IsEmpty Then FillColor = Color.White
+        If FillColor.IsEmpty Then FillColor = Color.Lime
         If ForeColor.IsEmpty Then ForeColor = Color.Black
         Select Case GraphType
             Case NetFlashGraphControls.GraphType.FlashBar, NetFlashGraphControls.GraphType.FlashLine, NetFlashGraphControls.GraphType.FlashPie
@@ -358,7 +360,7 @@ Public Class NetGraph
                 If Not Page Is Nothing Then
                     ' The movie is looked up in the FlashResources folder under the application
                     ' root.
-                    movie = Page.Request.ApplicationPath & "/FlashResources/" & swfFileName
+                    movie = Page.Request.ApplicationPath.TrimEnd("/"c) & "/FlashResources/" & swfFileName
                 Else
                     movie = "FlashResources/" & swfFileName
                 End If
@@ -372,9 +374,9 @@ Public Class NetGraph
             Dim ctrlUniqueID As String
 
             Try
-                ' PostURL is the page path without its query string. If this fails, both values
-                ' stay Nothing and concatenate as empty strings.
-                postBackURL = Page.Request.Path
+                ' PostURL is the page path without its query string, encoded for the attribute. If
+                ' this fails, both values stay Nothing and concatenate as empty strings.
+                postBackURL = HttpUtility.HtmlAttributeEncode(Page.Request.Path)
                 ctrlUniqueID = Me.UniqueID.ToString
             Catch ex As Exception
 
@@ -385,19 +387,21 @@ Public Class NetGraph
                 divHtml &= " style=""POSITION: absolute; LEFT: " & Style("LEFT") & "; TOP: " & Style("TOP") & """"
             End If
             divHtml &= ">"
-            flashSource = divHtml & "<!--url's used in the movie-->" & vbCrLf & "<!--text used in the movie-->" & vbCrLf & _
-                "<!-- saved from url=(0013)about:internet -->" & vbCrLf & _
-                "<object classid=""clsid:d27cdb6e-ae6d-11cf-96b8-444553540000"" codebase=""http://fpdownload.macromedia.com/pub/shockwave/cabs/flash/swflash.cab#version=7,0,0,0"" width=""" & MyW & """ " & _
-                "height=""" & MyH & """ id=""MyGraph"" align=""middle"">" & vbCrLf & _
-                "<param name=""allowScriptAccess"" value=""sameDomain"" />" & vbCrLf & _
-                "<param name=""movie"" value=""" & movie & "?GraphType=" & GraphType.ToString & _
+            ' The object and the embed tag load the same movie with the same settings.
+            movie &= "?GraphType=" & GraphType.ToString & _
                  "&FillTransparency=" & FillOpacity.ToString & "&BgColor=" & hexBackColor & _
                  "&GradientAngle=" & GradientAngle.ToString & "&GradientColor=" & hexGradientColor & "&TickCount=" & Environment.TickCount.ToString & "&PostURL=" & postBackURL & _
                  "&UniqueID=" & ctrlUniqueID & "&GraphHeight=" & MyH.ToString & "&GraphWidth=" & MyW.ToString & _
                  "&FillColor=" & hexFillColor & "&FontColor=" & hexFontColor & _
                  "&LineColor=" & hexLineColor & "&GridLineColor=" & hexGridLineColor & _
                  "&RightMargin=" & RightMargin.ToString & "&LeftMargin=" & LeftMargin.ToString & _
-                 "&TopMargin=" & TopMargin.ToString & "&BottomMargin=" & BottomMargin.ToString & """ />" & vbCrLf & _
+                 "&TopMargin=" & TopMargin.ToString & "&BottomMargin=" & BottomMargin.ToString
+            flashSource = divHtml & "<!--url's used in the movie-->" & vbCrLf & "<!--text used in the movie-->" & vbCrLf & _
+                "<!-- saved from url=(0013)about:internet -->" & vbCrLf & _
+                "<object classid=""clsid:d27cdb6e-ae6d-11cf-96b8-444553540000"" codebase=""http://fpdownload.macromedia.com/pub/shockwave/cabs/flash/swflash.cab#version=7,0,0,0"" width=""" & MyW & """ " & _
+                "height=""" & MyH & """ id=""MyGraph"" align=""middle"">" & vbCrLf & _
+                "<param name=""allowScriptAccess"" value=""sameDomain"" />" & vbCrLf & _
+                "<param name=""movie"" value=""" & movie & """ />" & vbCrLf & _
                 "<param name=""quality"" value=""high"" />" & vbCrLf & _
                 "<param name=""bgcolor"" value=""#" & hexBackColor & """ />" & vbCrLf & _
                 "<param name=""menu"" value=""false"" />" & vbCrLf & _
@@ -468,15 +472,16 @@ Public Class NetGraph
             bgColor = Me.BackColor
         End If
         If GridLineColor.IsEmpty Then GridLineColor = Color.Black
+        If LineColor.IsEmpty Then LineColor = Color.Black
         If ForeColor.IsEmpty Then ForeColor = Color.Blue
-        If FillColor.IsEmpty Then FillColor = Color.Transparent
-        If GradientColor.IsEmpty Then GradientColor = BackColor
+        If FillColor.IsEmpty Then FillColor = Color.Lime
+        If GradientColor.IsEmpty Then GradientColor = bgColor
         ' background gradient
         Dim r As New Rectangle(-1, -1, bmp.Width + 1, bmp.Height + 1)
-        ' Adding 180 puts BackColor on the start side. At angle 0, BackColor is on the left and
-        ' GradientColor on the right. The rectangle starts one pixel outside so the edge row and
-        ' column are covered.
-        Dim linGrBrush As New System.Drawing.Drawing2D.LinearGradientBrush(r, GradientColor, BackColor, GradientAngle + 180)
+        ' Adding 180 puts BackColor, or white when it is unset, on the start side. At angle 0,
+        ' BackColor is on the left and GradientColor on the right. The rectangle starts one pixel
+        ' outside so the edge row and column are covered.
+        Dim linGrBrush As New System.Drawing.Drawing2D.LinearGradientBrush(r, GradientColor, bgColor, GradientAngle + 180)
         g.FillRectangle(linGrBrush, New RectangleF(-1, -1, bmp.Width + 1, bmp.Height + 1))
         linGrBrush.Dispose()
         Dim e As New JpgRenderEventArgs(bmp, g, items)
@@ -507,10 +512,10 @@ Public Class NetGraph
             If Not dv.ItemColor.IsEmpty Then
                 hexItemColor = Mid(Hex(dv.ItemColor.ToArgb), 3, 100)
             End If
-            data &= "<Result><Label>" & dv.Label & "</Label>" & _
+            data &= "<Result><Label>" & System.Security.SecurityElement.Escape(dv.Label) & "</Label>" & _
             "<Value>" & dv.Value.ToString & "</Value>" & _
-            "<URL>" & dv.URL & "</URL>" & _
-            "<PopupLabel>" & dv.PopupLabel & "</PopupLabel>" & _
+            "<URL>" & System.Security.SecurityElement.Escape(dv.URL) & "</URL>" & _
+            "<PopupLabel>" & System.Security.SecurityElement.Escape(dv.PopupLabel) & "</PopupLabel>" & _
             "<ItemColor>" & hexItemColor & "</ItemColor>" & _
             "</Result>"
         Next
@@ -670,6 +675,7 @@ Public Class NetGraph
             Dim pos As New PointF(Convert.ToSingle(curPosX), bmp.Height - marginBottom)
             bmpAxis.MakeTransparent(bgColor)
             g.DrawImage(bmpAxis, pos)
+            bmpAxis.Dispose()
 
             curPosX += itemWidth + spacerWidth
             i += 1
@@ -738,6 +744,8 @@ Public Class NetGraph
             total += dv.Value
         Next
         largestTextWidth += 20
+        ' With only zeros every slice is empty.
+        If total = 0 Then total = 1
         Dim stackedValue As Decimal = 0
         Dim s As Integer
 
@@ -851,9 +859,11 @@ Public Class NetGraph
 
         marginBottom = GetBottomMargin(items, g) + Me.BottomMargin
 
-        ' This requires at least two items, since Count - 1 is the divisor. Points span the full
-        ' plot width, first point on the left axis.
-        distBetweenPoints = ((bmp.Width - marginRight - marginLeft) - (items.Count * stackGap)) / (items.Count - 1)
+        ' Count - 1 is the divisor, so a single point stays on the left axis. Points span the full
+        ' plot width, first point on the left axis, but step no further than the labels, whose
+        ' slots are capped at a sixth of the image plus their 3 px spacer.
+        If items.Count > 1 Then distBetweenPoints = ((bmp.Width - marginRight - marginLeft) - (items.Count * stackGap)) / (items.Count - 1)
+        If distBetweenPoints > CInt(bmp.Width / 6) + 3 Then distBetweenPoints = CInt(bmp.Width / 6) + 3
         Dim valuePerPixel As Decimal
         'Figure out the range of our values
         For Each dv As DataValue In items
@@ -864,9 +874,9 @@ Public Class NetGraph
             If dv.Value < minVal Then minVal = dv.Value
         Next
 
-        ' At least one nonzero value is needed; otherwise this is 0 and the division at 771
-        ' throws.
+        ' With only zeros this is 0, and 1 keeps every point on the baseline.
         valuePerPixel = (maxVal - minVal) / (bmp.Height - marginTop - marginBottom)
+        If valuePerPixel = 0 Then valuePerPixel = 1
         DrawGridLines(g, maxVal, bmp, marginTop, marginBottom, marginLeft, marginRight, CType(minVal, Integer))
         Dim last As New Point(-1, -1)
         Dim pnts As New GraphicsPath
@@ -925,8 +935,10 @@ Public Class NetGraph
         marginBottom = GetBottomMargin(items, g) + Me.BottomMargin
 
         ' Example: a 375 px plot with 5 items and 3 px spacing gives (375 - 15) / 5 = 72 px per
-        ' bar.
-        Dim barWidth As Decimal = ((bmp.Width - marginRight - marginLeft) - (items.Count * barSpacing)) / items.Count
+        ' bar. Bars are no wider than their labels' slots, a sixth of the image.
+        Dim barWidth As Decimal = 0
+        If items.Count <> 0 Then barWidth = ((bmp.Width - marginRight - marginLeft) - (items.Count * barSpacing)) / items.Count
+        If barWidth > CInt(bmp.Width / 6) Then barWidth = CInt(bmp.Width / 6)
 
         'Figure out the biggest value in our list
 
@@ -937,9 +949,9 @@ Public Class NetGraph
             End If
         Next
 
-        ' At least one positive value is needed; otherwise this is 0 and the division at 829
-        ' throws.
+        ' Without a positive value this is 0, and 1 keeps every bar on the baseline.
         Dim valuePerPixel As Decimal = maxVal / (bmp.Height - marginTop - marginBottom)
+        If valuePerPixel = 0 Then valuePerPixel = 1
 
         DrawGridLines(g, maxVal, bmp, marginTop, marginBottom, marginLeft, marginRight, 0)
         Dim offset As Decimal

@@ -149,7 +149,10 @@ Public Class JPegGraphs
         ' The texture brush repeats the image from the origin across a rectangle sized to the
         ' output bitmap, so any chart size is covered. For example, a 400x300 chart with a 20x30
         ' tile gets 20 by 10 copies.
-        e.Grahics.FillRectangle(New TextureBrush(menubar), New RectangleF(0, 0, e.Bitmap.Width, e.Bitmap.Height))
+        Using tile As New TextureBrush(menubar)
+            e.Grahics.FillRectangle(tile, New RectangleF(0, 0, e.Bitmap.Width, e.Bitmap.Height))
+        End Using
+        menubar.Dispose()
 
         Dim logopath As String = Server.MapPath(Request.ApplicationPath) & "/Images/Header.png"
 
@@ -158,5 +161,6 @@ Public Class JPegGraphs
         ' Drawn at the top-left corner at its own size rather than stretched, so a logo larger
         ' than the chart is cut off at the edges.
         e.Grahics.DrawImage(logoimage, New PointF(0, 0))
+        logoimage.Dispose()
     End Sub
 End Class

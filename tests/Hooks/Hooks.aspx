@@ -7,6 +7,8 @@
         <cc1:NetGraph id="Replaced" runat="server" GraphType="JpgBar" BackColor="White"></cc1:NetGraph>
         <cc1:NetGraph id="Best" runat="server" GraphType="JpgBar" BackColor="White" GraphQuality="Best"></cc1:NetGraph>
         <cc1:NetGraph id="Lowest" runat="server" GraphType="JpgBar" BackColor="White" GraphQuality="Lowest"></cc1:NetGraph>
+        <cc1:NetGraph id="LineGraph" runat="server" GraphType="JpgLine" FillColor="SteelBlue"></cc1:NetGraph>
+        <cc1:NetGraph id="PieGraph" runat="server"></cc1:NetGraph>
     </form>
 </body>
 </html>
