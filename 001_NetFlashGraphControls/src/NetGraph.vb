@@ -450,7 +450,7 @@ Public Class NetGraph
     Protected Sub RenderGraphData(ByVal items As DataValues)
         ' The chart family comes from the query string, not from the property. Enum.Parse throws
         ' if the value is missing or not an exact member name, and OnPreRender catches that. Which
-        ' JPEG chart is drawn is still chosen from the GraphType property at 433.
+        ' JPEG chart is drawn is still chosen from the GraphType property in RenderJPGGraphData.
         Select Case CType([Enum].Parse(Me.GraphType.GetType(), Page.Request.QueryString("GraphType")), NetFlashGraphControls.GraphType)
             Case NetFlashGraphControls.GraphType.FlashBar, NetFlashGraphControls.GraphType.FlashLine, NetFlashGraphControls.GraphType.FlashPie
                 RenderFlashGraphData(items)
@@ -661,7 +661,7 @@ Public Class NetGraph
 
             Dim go As Graphics = Graphics.FromImage(bmpAxis)
             Dim bgColor As Color = Color.FromArgb(255, 255 - ForeColor.R, 255 - ForeColor.B, 255 - ForeColor.G)
-            ' The fill colour is derived from ForeColor so that MakeTransparent at 585 can remove
+            ' The fill colour is derived from ForeColor so that MakeTransparent below can remove
             ' the background while leaving the text.
             go.FillRectangle(New SolidBrush(bgColor), New Rectangle(0, 0, bmp.Width, bmp.Height))
             Dim textHeight As Decimal = DrawAngleText(go, text)
