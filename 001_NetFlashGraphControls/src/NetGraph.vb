@@ -649,8 +649,8 @@ Public Class NetGraph
                 itemWidth = stackedTextWidth / (items.Count - 1)
             End If
         End If
-        Dim t As Integer = bmp.Width / 6
-        If itemWidth > t Then itemWidth = t
+        Dim maxItemWidth As Integer = bmp.Width / 6
+        If itemWidth > maxItemWidth Then itemWidth = maxItemWidth
         Dim i As Integer = 0
         For Each dv As DataValue In items
             Dim text As String = dv.Label
@@ -664,13 +664,13 @@ Public Class NetGraph
             ' The fill colour is derived from ForeColor so that MakeTransparent below can remove
             ' the background while leaving the text.
             go.FillRectangle(New SolidBrush(bgColor), New Rectangle(0, 0, bmp.Width, bmp.Height))
-            Dim textHeight As Decimal = DrawAngleText(go, text)
+            Dim textWidth As Decimal = DrawAngleText(go, text)
             go.Dispose()
 
             ' DrawAngleText returns the label's horizontal extent, cos(25°) times its width.
             ' Subtracting it puts the label's upper-right end at the middle of its slot, so the
             ' slanted text ends under the bar or point.
-            curPosX = marginLeft + spacerWidth + (i * itemWidth) + (i * spacerWidth) - textHeight + CInt(itemWidth / 2) + offsetX
+            curPosX = marginLeft + spacerWidth + (i * itemWidth) + (i * spacerWidth) - textWidth + CInt(itemWidth / 2) + offsetX
 
             Dim pos As New PointF(Convert.ToSingle(curPosX), bmp.Height - marginBottom)
             bmpAxis.MakeTransparent(bgColor)
@@ -747,7 +747,7 @@ Public Class NetGraph
         ' With only zeros every slice is empty.
         If total = 0 Then total = 1
         Dim stackedValue As Decimal = 0
-        Dim s As Integer
+        Dim pieSize As Integer
 
         lineWidth = 2
 
@@ -755,14 +755,14 @@ Public Class NetGraph
         ' column (the widest label + 20). Example: 435 x 265 with no margins and an 80 px label
         ' gives min(265, 335) = 265, then 261 after the line allowance.
         If MyHeight - TopMargin - BottomMargin > MyWidth - largestTextWidth - LeftMargin - RightMargin Then
-            s = MyWidth - largestTextWidth - RightMargin - LeftMargin
+            pieSize = MyWidth - largestTextWidth - RightMargin - LeftMargin
         Else
-            s = MyHeight - TopMargin - BottomMargin
+            pieSize = MyHeight - TopMargin - BottomMargin
         End If
-        s -= lineWidth * 2
+        pieSize -= lineWidth * 2
         Dim r As Rectangle
-        r = New Rectangle(1 + LeftMargin, 1 + TopMargin, s, s)
-        DrawLegend(bmp, g, items, s)
+        r = New Rectangle(1 + LeftMargin, 1 + TopMargin, pieSize, pieSize)
+        DrawLegend(bmp, g, items, pieSize)
         ' draw single items
         items.Reverse()
         For Each dv As DataValue In items
@@ -787,16 +787,16 @@ Public Class NetGraph
             ' Draw the path to the screen.
             go.FillPath(pthGrBrush, gp)
 
-            Dim inc2 As Object = (dv.Value / total) * 360
+            Dim sweepAngle As Object = (dv.Value / total) * 360
             ' This masks the rest of the circle, starting where the slice ends. Example: value 25
-            ' of total 100 gives inc2 = 90, so the slice sweeps 90 degrees and the mask covers the
-            ' other 270.
-            go.FillPie(New SolidBrush(Color.White), r, CSng(stackedValue + inc2), CSng(360 - inc2))
+            ' of total 100 gives sweepAngle = 90, so the slice sweeps 90 degrees and the mask covers
+            ' the other 270.
+            go.FillPie(New SolidBrush(Color.White), r, CSng(stackedValue + sweepAngle), CSng(360 - sweepAngle))
 
             Dim col As Color
             col = Me.LineColor
-            go.DrawPie(New Pen(col, lineWidth), r, stackedValue, inc2)
-            stackedValue += inc2
+            go.DrawPie(New Pen(col, lineWidth), r, stackedValue, sweepAngle)
+            stackedValue += sweepAngle
             b.MakeTransparent(Color.White)
 
             g.DrawImage(b, New Point(0, 0))
@@ -805,7 +805,7 @@ Public Class NetGraph
         Next
     End Sub
 
-    Private Function DrawLegend(ByVal bmp As Bitmap, ByVal g As Graphics, ByVal items As DataValues, ByVal radius As Integer) As Integer
+    Private Function DrawLegend(ByVal bmp As Bitmap, ByVal g As Graphics, ByVal items As DataValues, ByVal pieSize As Integer) As Integer
         Dim yPos As Integer = 10
         Dim textcolor As Color
         For Each dv As DataValue In items
@@ -813,7 +813,7 @@ Public Class NetGraph
             Dim gp As New GraphicsPath
             ' Legend rows start right of the pie at 10 px plus TopMargin and step 18 px, each with
             ' a 15 px swatch.
-            Dim r As New Rectangle(radius + 3 + LeftMargin, yPos + 3 + TopMargin, 15, 15)
+            Dim r As New Rectangle(pieSize + 3 + LeftMargin, yPos + 3 + TopMargin, 15, 15)
             gp.AddRectangle(r)
 
             Dim pthGrBrush As New PathGradientBrush(gp)
@@ -828,7 +828,7 @@ Public Class NetGraph
                 textcolor = Color.Black
             Else : textcolor = Me.ForeColor
             End If
-            g.DrawString(dv.Label, MyFont, New SolidBrush(textcolor), radius + 18 + LeftMargin, yPos + TopMargin)
+            g.DrawString(dv.Label, MyFont, New SolidBrush(textcolor), pieSize + 18 + LeftMargin, yPos + TopMargin)
             yPos += 18
 
         Next
@@ -912,10 +912,10 @@ Public Class NetGraph
         pnts.AddLine(New Point(marginLeft, bmp.Height - marginBottom), pntStart)
         ' The percentage becomes alpha: 50 gives 127.5, which Convert.ToInt32 rounds to even,
         ' giving 128. Values outside 0-100 give an alpha that Color.FromArgb rejects.
-        Dim newA As Integer = Convert.ToInt32((Me.FillOpacity * 255) / 100)
-        Dim newcol As Color = Color.FromArgb(newA, Me.FillColor.R, Me.FillColor.G, Me.FillColor.B)
+        Dim fillAlpha As Integer = Convert.ToInt32((Me.FillOpacity * 255) / 100)
+        Dim fillCol As Color = Color.FromArgb(fillAlpha, Me.FillColor.R, Me.FillColor.G, Me.FillColor.B)
 
-        g.FillPath(New SolidBrush(newcol), pnts)
+        g.FillPath(New SolidBrush(fillCol), pnts)
         ' A negative offset of half the point spacing moves labels from slot centres toward the
         ' points.
         DrawBottomCaption(maxVal, g, items, bmp, marginRight, marginLeft, marginTop, marginBottom, minVal, Convert.ToInt32((-1 * distBetweenPoints / 2)))
