@@ -27,7 +27,6 @@ Public Class NetGraph
     ''' </summary>
     Public Event BeforeFlushResponse As BeforeFlushResponseEventHandler
 
-    Private _text As String
     ''' <summary>
     ''' These are fallback colours for items without ItemColor, cycled in order.
     ''' </summary>
@@ -285,14 +284,12 @@ Public Class NetGraph
 
             Dim sPostback As String
             Try
-                Dim sTmp As String
                 sPostback = MyBase.Page.Request.Url.ToString
-                sTmp = Me.UniqueID.ToString
                 ' The URL is absolute, so "?" cannot be at index 0 and > 0 means it is present.
                 If sPostback.IndexOf("?") > 0 Then
-                    sPostback &= "&Ctrl=" & sTmp
+                    sPostback &= "&Ctrl=" & Me.UniqueID
                 Else
-                    sPostback &= "?Ctrl=" & sTmp
+                    sPostback &= "?Ctrl=" & Me.UniqueID
                 End If
                 sPostback &= "&TickCount=" & Environment.TickCount.ToString
                 sPostback &= "&GraphType=" & GraphType.ToString
@@ -323,14 +320,8 @@ Public Class NetGraph
             ' An empty gradient colour gives a flat BackColor background.
             If GradientColor.IsEmpty Then GradientColor = Me.BackColor
 
-            Dim MyH As Integer = 265
-            Dim MyW As Integer = 435
-            If InStr(Width.ToString, "px", CompareMethod.Text) > 0 Then
-                MyW = Replace(Width.ToString, "px", "")
-            End If
-            If InStr(Height.ToString, "px", CompareMethod.Text) > 0 Then
-                MyH = Replace(Height.ToString, "px", "")
-            End If
+            Dim MyH As Integer = MyHeight
+            Dim MyW As Integer = MyWidth
             ' Hex of an opaque colour's ARGB is 8 digits with alpha first. Mid from position 3
             ' keeps RRGGBB, e.g. Color.Red is FFFF0000, which gives FF0000. This relies on alpha
             ' being at least &H10.
@@ -377,7 +368,7 @@ Public Class NetGraph
                 ' PostURL is the page path without its query string, encoded for the attribute. If
                 ' this fails, both values stay Nothing and concatenate as empty strings.
                 postBackURL = HttpUtility.HtmlAttributeEncode(Page.Request.Path)
-                ctrlUniqueID = Me.UniqueID.ToString
+                ctrlUniqueID = Me.UniqueID
             Catch ex As Exception
 
             End Try
@@ -451,7 +442,7 @@ Public Class NetGraph
         ' The chart family comes from the query string, not from the property. Enum.Parse throws
         ' if the value is missing or not an exact member name, and OnPreRender catches that. Which
         ' JPEG chart is drawn is still chosen from the GraphType property in RenderJPGGraphData.
-        Select Case CType([Enum].Parse(Me.GraphType.GetType(), Page.Request.QueryString("GraphType")), NetFlashGraphControls.GraphType)
+        Select Case CType([Enum].Parse(GetType(GraphType), Page.Request.QueryString("GraphType")), NetFlashGraphControls.GraphType)
             Case NetFlashGraphControls.GraphType.FlashBar, NetFlashGraphControls.GraphType.FlashLine, NetFlashGraphControls.GraphType.FlashPie
                 RenderFlashGraphData(items)
             Case NetFlashGraphControls.GraphType.JpgBar, NetFlashGraphControls.GraphType.JpgLine, NetFlashGraphControls.GraphType.JpgPie
@@ -620,7 +611,7 @@ Public Class NetGraph
         Return curMargin + 7
     End Function
 
-    Private Function DrawBottomCaption(ByVal maxValue As Decimal, ByVal g As Graphics, ByVal items As DataValues, ByVal bmp As Bitmap, ByVal marginRight As Integer, ByVal marginLeft As Integer, ByVal marginTop As Integer, ByVal marginBottom As Integer, ByVal minValue As Decimal, ByVal offsetX As Integer) As Integer
+    Private Sub DrawBottomCaption(ByVal maxValue As Decimal, ByVal g As Graphics, ByVal items As DataValues, ByVal bmp As Bitmap, ByVal marginRight As Integer, ByVal marginLeft As Integer, ByVal marginTop As Integer, ByVal marginBottom As Integer, ByVal minValue As Decimal, ByVal offsetX As Integer)
         Dim f As New Font("Arial", 8)
         'Figure out how wide the text labels should be
         Dim plotWidth As Integer = bmp.Width - marginRight - marginLeft
@@ -636,8 +627,6 @@ Public Class NetGraph
         End If
 
         Dim itemWidth As Integer = marginLeft + spacerWidth
-        Dim count As Integer = 0
-        Dim unitSize As Decimal = (maxValue - minValue) / (bmp.Height - marginTop - marginBottom)
         Dim curPosX As Decimal = marginLeft + (itemWidth) + spacerWidth
         If items.Count <> 0 Then
             ' Line graphs divide by Count - 1 because the end points sit on both plot edges. The
@@ -681,7 +670,7 @@ Public Class NetGraph
             i += 1
         Next
 
-    End Function
+    End Sub
 
     Private Function DrawAngleText(ByVal g As Graphics, ByVal text As String) As Decimal
         Dim size As SizeF = g.MeasureString(text, MyFont)
@@ -702,13 +691,11 @@ Public Class NetGraph
         If GridLineColor.IsEmpty Then GridLineColor = Color.Black
         Dim p As New Pen(GridLineColor, 3)
         Dim thinPen As New Pen(GridLineColor, 1)
-        'Determine the current value each unit of vertical spacing is worth
-        Dim unitSize As Decimal = (maxValue - minValue) / (bmp.Height - marginTop - marginBottom)
         'Draw the main axis lines
         g.DrawLine(p, marginLeft, marginTop, marginLeft, (bmp.Height - marginBottom))
         g.DrawLine(p, marginLeft, (bmp.Height - marginBottom), bmp.Width - marginRight, bmp.Height - marginBottom)
         'Draw 10 tick marks on the axes
-        Dim interval As Object = ((bmp.Height - marginTop - marginBottom) / 10)
+        Dim interval As Double = ((bmp.Height - marginTop - marginBottom) / 10)
 
         Dim valueIncrement As Decimal = (maxValue - minValue) / 10
         Dim i As Integer = 0
@@ -787,15 +774,13 @@ Public Class NetGraph
             ' Draw the path to the screen.
             go.FillPath(pthGrBrush, gp)
 
-            Dim sweepAngle As Object = (dv.Value / total) * 360
+            Dim sweepAngle As Decimal = (dv.Value / total) * 360
             ' This masks the rest of the circle, starting where the slice ends. Example: value 25
             ' of total 100 gives sweepAngle = 90, so the slice sweeps 90 degrees and the mask covers
             ' the other 270.
             go.FillPie(New SolidBrush(Color.White), r, CSng(stackedValue + sweepAngle), CSng(360 - sweepAngle))
 
-            Dim col As Color
-            col = Me.LineColor
-            go.DrawPie(New Pen(col, lineWidth), r, stackedValue, sweepAngle)
+            go.DrawPie(New Pen(Me.LineColor, lineWidth), r, stackedValue, sweepAngle)
             stackedValue += sweepAngle
             b.MakeTransparent(Color.White)
 
@@ -805,11 +790,10 @@ Public Class NetGraph
         Next
     End Sub
 
-    Private Function DrawLegend(ByVal bmp As Bitmap, ByVal g As Graphics, ByVal items As DataValues, ByVal pieSize As Integer) As Integer
+    Private Sub DrawLegend(ByVal bmp As Bitmap, ByVal g As Graphics, ByVal items As DataValues, ByVal pieSize As Integer)
         Dim yPos As Integer = 10
         Dim textcolor As Color
         For Each dv As DataValue In items
-            Dim size As SizeF = g.MeasureString(dv.Label, MyFont)
             Dim gp As New GraphicsPath
             ' Legend rows start right of the pie at 10 px plus TopMargin and step 18 px, each with
             ' a 15 px swatch.
@@ -833,7 +817,7 @@ Public Class NetGraph
 
         Next
 
-    End Function
+    End Sub
 
     Private Sub RenderJpgLine(ByVal bmp As Bitmap, ByVal g As Graphics, ByVal items As DataValues)
         ' Both bounds start at 0, so the value range always includes 0. All-positive data gets a
@@ -847,11 +831,9 @@ Public Class NetGraph
         Dim distBetweenPoints As Decimal = 0
 
         Dim stackGap As Integer = 0
-        Dim marginLeft As Integer = 70
-        marginLeft = GetLeftMargin(items, g) + Me.LeftMargin
+        Dim marginLeft As Integer = GetLeftMargin(items, g) + Me.LeftMargin
         Dim marginRight As Integer = Me.RightMargin + 10
         Dim currentXPos As Decimal = marginLeft
-        Dim currentYPos As Decimal = 0
 
         ' Prepare pens to draw the single axes
 
@@ -889,7 +871,7 @@ Public Class NetGraph
             yPos = (dv.Value / valuePerPixel) - (minVal / valuePerPixel)
 
             yPos = bmp.Height - marginBottom - yPos
-            g.DrawLine(line, CType(currentXPos, Single), CType(marginTop, Single), CType(currentXPos, Single), CType((bmp.Height - marginBottom), Single))
+            g.DrawLine(line, currentXPos, marginTop, currentXPos, bmp.Height - marginBottom)
 
             If last.X > -1 Then
                 Dim curPnt As Point = New Point(CType(currentXPos, Integer), yPos)
@@ -926,11 +908,9 @@ Public Class NetGraph
     Private Sub RenderJpgBar(ByVal bmp As Bitmap, ByVal g As Graphics, ByVal items As DataValues)
         Dim maxVal As Decimal = 0
         Dim marginTop As Integer = 10 + Me.TopMargin
-        Dim distBetweenBars As Integer = 30
         Dim barSpacing As Integer = 3
-        Dim marginBottom As Integer = 60
-        Dim marginLeft As Integer = 60
-        marginLeft = GetLeftMargin(items, g) + Me.LeftMargin
+        Dim marginBottom As Integer
+        Dim marginLeft As Integer = GetLeftMargin(items, g) + Me.LeftMargin
         Dim marginRight As Integer = Me.RightMargin + 10
         marginBottom = GetBottomMargin(items, g) + Me.BottomMargin
 
@@ -971,8 +951,6 @@ Public Class NetGraph
             pthGrBrush.SurroundColors = New Color() {dv.ItemColor}
 
             g.FillPath(pthGrBrush, p1)
-
-            Dim p2 As New RectangleF(Convert.ToSingle(marginLeft + offset + barSpacing), Convert.ToSingle(topPos), Convert.ToSingle(barWidth), Convert.ToSingle(curHeight))
 
             ' The offset accumulates as Decimal, so per-bar rounding to whole pixels does not
             ' drift across the row.
