@@ -52,10 +52,7 @@ Public Class _Default
         e.Add("Dec 04", 178225, "http://www.chart-vendor.example", "December 2004")
     End Sub
 
-    ''' <summary>
-    ''' Wired by the Handles clause to GraphBinding even though the name says DataBinding.
-    ''' </summary>
-    Private Sub NetGraph2_DataBinding(ByVal sender As Object, ByVal e As NetFlashGraphControls.DataValues) Handles NetGraph2.GraphBinding
+    Private Sub NetGraph2_GraphBinding(ByVal sender As Object, ByVal e As NetFlashGraphControls.DataValues) Handles NetGraph2.GraphBinding
 
         ' Fruit are red and vegetables purple; the colour argument is the only thing marking the
         ' two groups.

@@ -54,11 +54,7 @@ Public Class JPegGraphs
         e.Add("Dec 04", 178225, "http://www.chart-vendor.example", "December 2004")
     End Sub
 
-    ''' <summary>
-    ''' The Handles clause ties this to GraphBinding despite the method name; renaming the method
-    ''' does not change the wiring.
-    ''' </summary>
-    Private Sub NetGraph2_DataBinding(ByVal sender As Object, ByVal e As NetFlashGraphControls.DataValues) Handles NetGraph2.GraphBinding
+    Private Sub NetGraph2_GraphBinding(ByVal sender As Object, ByVal e As NetFlashGraphControls.DataValues) Handles NetGraph2.GraphBinding
 
         ' Only the colour argument separates fruit (red) from vegetables (purple); the blank line
         ' has no effect on the data.
