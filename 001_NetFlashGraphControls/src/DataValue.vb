@@ -20,10 +20,10 @@ Public Class DataValue
 	''' <summary>
 	''' ItemColor is not taken here and stays Color.Empty unless set afterwards.
 	''' </summary>
-	Public Sub New(ByVal label As String, ByVal value As Decimal, ByVal uRL As String, ByVal popupLabel As String)
+	Public Sub New(ByVal label As String, ByVal value As Decimal, ByVal url As String, ByVal popupLabel As String)
 		Me._Label = label
 		Me._Value = value
-		Me._URL = uRL
+		Me._URL = url
 		Me._PopupLabel = popupLabel
 	End Sub
 

@@ -20,9 +20,9 @@ Public Class DataValues
 		Return dataValue
 	End Function
 
-	Public Function Add(ByVal label As String, ByVal value As Decimal, ByVal uRL As String, ByVal popUpLabel As String) As DataValue
+	Public Function Add(ByVal label As String, ByVal value As Decimal, ByVal url As String, ByVal popupLabel As String) As DataValue
 
-		Dim dv As New DataValue(label, value, uRL, popUpLabel)
+		Dim dv As New DataValue(label, value, url, popupLabel)
 		Return Add(dv)
 
 	End Function
@@ -30,9 +30,9 @@ Public Class DataValues
 	''' <summary>
 	''' The colour is set before the point is added.
 	''' </summary>
-	Public Function Add(ByVal label As String, ByVal value As Decimal, ByVal uRL As String, ByVal popUpLabel As String, ByVal itemColor As System.Drawing.Color) As DataValue
+	Public Function Add(ByVal label As String, ByVal value As Decimal, ByVal url As String, ByVal popupLabel As String, ByVal itemColor As System.Drawing.Color) As DataValue
 
-		Dim dv As New DataValue(label, value, uRL, popUpLabel)
+		Dim dv As New DataValue(label, value, url, popupLabel)
 		dv.ItemColor = itemColor
 		Return Add(dv)
 
