@@ -596,6 +596,13 @@ Public Class NetGraph
         Return curMargin + 10
     End Function
 
+    ''' <summary>
+    ''' A bar, a point's step and a label's slot are each at most a sixth of the image wide.
+    ''' </summary>
+    Private Function MaxSlotWidth(ByVal bmp As Bitmap) As Integer
+        Return CInt(bmp.Width / 6)
+    End Function
+
     Private Function GetLeftMargin(ByVal items As DataValues, ByVal g As Graphics) As Integer
         'Figure out how big the left margin needs to be
         Dim curMargin As Integer = 0
@@ -638,7 +645,7 @@ Public Class NetGraph
                 itemWidth = stackedTextWidth / (items.Count - 1)
             End If
         End If
-        Dim maxItemWidth As Integer = bmp.Width / 6
+        Dim maxItemWidth As Integer = MaxSlotWidth(bmp)
         If itemWidth > maxItemWidth Then itemWidth = maxItemWidth
         Dim i As Integer = 0
         For Each dv As DataValue In items
@@ -845,7 +852,7 @@ Public Class NetGraph
         ' plot width, first point on the left axis, but step no further than the labels, whose
         ' slots are capped at a sixth of the image plus their 3 px spacer.
         If items.Count > 1 Then distBetweenPoints = ((bmp.Width - marginRight - marginLeft) - (items.Count * stackGap)) / (items.Count - 1)
-        If distBetweenPoints > CInt(bmp.Width / 6) + 3 Then distBetweenPoints = CInt(bmp.Width / 6) + 3
+        If distBetweenPoints > MaxSlotWidth(bmp) + 3 Then distBetweenPoints = MaxSlotWidth(bmp) + 3
         Dim valuePerPixel As Decimal
         'Figure out the range of our values
         For Each dv As DataValue In items
@@ -918,7 +925,7 @@ Public Class NetGraph
         ' bar. Bars are no wider than their labels' slots, a sixth of the image.
         Dim barWidth As Decimal = 0
         If items.Count <> 0 Then barWidth = ((bmp.Width - marginRight - marginLeft) - (items.Count * barSpacing)) / items.Count
-        If barWidth > CInt(bmp.Width / 6) Then barWidth = CInt(bmp.Width / 6)
+        If barWidth > MaxSlotWidth(bmp) Then barWidth = MaxSlotWidth(bmp)
 
         'Figure out the biggest value in our list
 
